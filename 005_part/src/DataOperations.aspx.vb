@@ -105,7 +105,7 @@ Public Class DataOperations
         Dim objConnection As OleDb.OleDbConnection
         Dim strConnection As String
         Dim strSQL As String
-        strConnection = "Provider=Microsoft.Jet.OleDb.4.0; Data Source=c:\ensight\cyvelix.mdb;"
+        strConnection = "Provider=Microsoft.Jet.OleDb.4.0; Data Source=C:\tellador\cyvelix.mdb;"
         objConnection = New OleDb.OleDbConnection(strConnection)
         strSQL = "SELECT * FROM svc_system_documentation WHERE documentation_no = ?"
         dasvc_system_documentation = New OleDb.OleDbDataAdapter(strSQL, objConnection)
@@ -185,7 +185,7 @@ Public Class DataOperations
         Dim objConnection As OleDb.OleDbConnection
         Dim strConnection As String
         Dim strSQL As String
-        strConnection = "Provider=Microsoft.Jet.OleDb.4.0; Data Source=c:\ensight\cyvelix.mdb;"
+        strConnection = "Provider=Microsoft.Jet.OleDb.4.0; Data Source=C:\tellador\cyvelix.mdb;"
         objConnection = New OleDb.OleDbConnection(strConnection)
         strSQL = "SELECT * FROM svc_system_documentation WHERE documentation_no = ?"
         dasvc_system_documentation = New OleDb.OleDbDataAdapter(strSQL, objConnection)
@@ -280,7 +280,7 @@ Public Class DataOperations
         Dim objConnection As OleDb.OleDbConnection
         Dim strSQL As String
 
-        strConnection = "Provider=Microsoft.Jet.OleDb.4.0; Data Source=c:\ensight\cyvelix.mdb;"
+        strConnection = "Provider=Microsoft.Jet.OleDb.4.0; Data Source=C:\tellador\cyvelix.mdb;"
         objConnection = New OleDb.OleDbConnection(strConnection)
         strSQL = "SELECT * FROM svc_system_documentation WHERE documentation_no = 1"
         dasvc_system_documentation = New OleDb.OleDbDataAdapter(strSQL, objConnection)
@@ -361,7 +361,7 @@ Public Class DataOperations
         Dim objConnection As OleDb.OleDbConnection
         Dim strSQL As String
 
-        strConnection = "Provider=Microsoft.Jet.OleDb.4.0; Data Source=c:\ensight\cyvelix.mdb;"
+        strConnection = "Provider=Microsoft.Jet.OleDb.4.0; Data Source=C:\tellador\cyvelix.mdb;"
         objConnection = New OleDb.OleDbConnection(strConnection)
         strSQL = "SELECT * FROM svc_system_documentation WHERE documentation_no = ?"
         dasvc_system_documentation = New OleDb.OleDbDataAdapter(strSQL, objConnection)
@@ -446,7 +446,7 @@ Public Class DataOperations
         Dim objConnection As OleDb.OleDbConnection
         Dim strSQL As String
 
-        strConnection = "Provider=Microsoft.Jet.OleDb.4.0; Data Source=c:\ensight\cyvelix.mdb;"
+        strConnection = "Provider=Microsoft.Jet.OleDb.4.0; Data Source=C:\tellador\cyvelix.mdb;"
         objConnection = New OleDb.OleDbConnection(strConnection)
         strSQL = "SELECT * FROM svc_system_documentation WHERE documentation_no = ?"
         dasvc_system_documentation = New OleDb.OleDbDataAdapter(strSQL, objConnection)
@@ -532,7 +532,7 @@ Public Class DataOperations
     End Sub
 
     Private Sub ModifyPersonalization()
-        Dim strConnection As String = "Provider=Microsoft.Jet.OleDb.4.0; Data Source=C:\ensight\cyvelix.mdb;"
+        Dim strConnection As String = "Provider=Microsoft.Jet.OleDb.4.0; Data Source=C:\tellador\cyvelix.mdb;"
         Dim strSQL As String = "SELECT * FROM personalization_master"
         Dim objConnection As New OleDb.OleDbConnection(strConnection)
         Dim coibuilder As OleDbCommandBuilder
