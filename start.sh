@@ -7,7 +7,7 @@ set -e
 cd "$(dirname "$0")"
 if [ "$1" = stop ]; then
     RUN=${TMPDIR:-/tmp}/site-${2:-8080}
-    kill "$(cat "$RUN/nginx.pid")" "$(cat "$RUN/mono.pid")" 2>/dev/null || true
+    kill $(cat "$RUN/nginx.pid" "$RUN/mono.pid" 2>/dev/null) 2>/dev/null || true
     exit 0
 fi
 PORT=${1:-8080}

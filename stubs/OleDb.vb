@@ -46,15 +46,33 @@ Namespace System.Data.OleDb
         End Property
 
         Public Function Fill(ByVal dataSet As DataSet, ByVal srcTable As String) As Integer
-            Return Adapter.Fill(dataSet, srcTable)
+            Try
+                Return Adapter.Fill(dataSet, srcTable)
+            Catch ex As SqliteException
+                Throw OneLine(ex)
+            End Try
         End Function
 
         Public Function Fill(ByVal dataSet As DataSet) As Integer
-            Return Adapter.Fill(dataSet)
+            Try
+                Return Adapter.Fill(dataSet)
+            Catch ex As SqliteException
+                Throw OneLine(ex)
+            End Try
         End Function
 
         Public Function Update(ByVal dataSet As DataSet) As Integer
-            Return Adapter.Update(dataSet)
+            Try
+                Return Adapter.Update(dataSet)
+            Catch ex As SqliteException
+                Throw OneLine(ex)
+            End Try
+        End Function
+
+        ' Jet's messages are one line, and the pages put them into a script's quoted string; SQLite's
+        ' break after "SQLite error".
+        Private Shared Function OneLine(ByVal ex As SqliteException) As Exception
+            Return New DataException(ex.Message.Replace(vbCrLf, " ").Replace(vbLf, " "), ex)
         End Function
     End Class
 
