@@ -46,33 +46,25 @@ Namespace System.Data.OleDb
         End Property
 
         Public Function Fill(ByVal dataSet As DataSet, ByVal srcTable As String) As Integer
-            Try
-                Return Adapter.Fill(dataSet, srcTable)
-            Catch ex As SqliteException
-                Throw OneLine(ex)
-            End Try
+            Return OneLineErrors(Function() Adapter.Fill(dataSet, srcTable))
         End Function
 
         Public Function Fill(ByVal dataSet As DataSet) As Integer
-            Try
-                Return Adapter.Fill(dataSet)
-            Catch ex As SqliteException
-                Throw OneLine(ex)
-            End Try
+            Return OneLineErrors(Function() Adapter.Fill(dataSet))
         End Function
 
         Public Function Update(ByVal dataSet As DataSet) As Integer
-            Try
-                Return Adapter.Update(dataSet)
-            Catch ex As SqliteException
-                Throw OneLine(ex)
-            End Try
+            Return OneLineErrors(Function() Adapter.Update(dataSet))
         End Function
 
         ' Jet's messages are one line, and the pages put them into a script's quoted string; SQLite's
         ' break after "SQLite error".
-        Private Shared Function OneLine(ByVal ex As SqliteException) As Exception
-            Return New DataException(ex.Message.Replace(vbCrLf, " ").Replace(vbLf, " "), ex)
+        Private Shared Function OneLineErrors(ByVal work As Func(Of Integer)) As Integer
+            Try
+                Return work()
+            Catch ex As SqliteException
+                Throw New DataException(ex.Message.Replace(vbCrLf, " ").Replace(vbLf, " "), ex)
+            End Try
         End Function
     End Class
 
