@@ -1,6 +1,7 @@
 #!/bin/bash
-# Starts the site on 127.0.0.1: mono-fastcgi-server4 behind nginx, the VB page-compiler shim first on
-# its PATH; creates App_Data/cyvelix.mdb from App_Data/schema.sql when it is missing. Prints the address.
+# Builds the solution, then starts the site on 127.0.0.1: mono-fastcgi-server4 behind nginx, the VB
+# page-compiler shim first on its PATH; creates App_Data/cyvelix.mdb from App_Data/schema.sql when it
+# is missing. Prints the address.
 #   ./start.sh [PORT] [SITE_DIR]      (defaults: 8080 and site/)
 #   ./start.sh stop [PORT]
 set -e
@@ -10,6 +11,7 @@ if [ "$1" = stop ]; then
     kill $(cat "$RUN/nginx.pid" "$RUN/mono.pid" 2>/dev/null) 2>/dev/null || true
     exit 0
 fi
+dotnet build App.slnx -v q -nologo >&2
 PORT=${1:-8080}
 SITE=$(realpath "${2:-site}")
 RUN=${TMPDIR:-/tmp}/site-$PORT

@@ -38,13 +38,13 @@ Public Class DataOperationsTests
 
     <Fact>
     Public Sub UpdateChangesTheEditedFieldsOnly()
-        Dim number As Long = site.AddRecord("application_no", "U1", "application_name", "Old name", "sla_rto", "4", "it_support_name", "Ann", "sla_review_frequency", "Monthly")
+        Dim number As Long = site.AddRecord("application_no", "U1", "application_name", "Old name", "sla_rto", "4", "it_support_name", "Ann", "sla_review_frequency", "Monthly", "max_users", "1500")
         Dim form As Page = browser.Get("DataOperations_pri.aspx?lang=pri&mode=update&documentation_no=" & number)
         Assert.DoesNotMatch("name=""btnUpdate""[^>]*disabled", form.Body)
         Dim updated As Page = browser.Click(form, "btnUpdate", "txtapplication_name", "New name", "ddwnlsla_review_frequency", "Quarterly")
         Assert.Contains("Data has been successfully updated as requested.", updated.Body)
         Dim stored As DataRow = Row(number)
-        Assert.Equal({"U1", "New name", "4", "Ann", "Quarterly"}, {stored("application_no"), stored("application_name"), stored("sla_rto"), stored("it_support_name"), stored("sla_review_frequency")})
+        Assert.Equal({"U1", "New name", "4", "Ann", "Quarterly", "1500"}, {stored("application_no"), stored("application_name"), stored("sla_rto"), stored("it_support_name"), stored("sla_review_frequency"), stored("max_users").ToString()})
     End Sub
 
     <Fact>

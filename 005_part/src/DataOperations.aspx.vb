@@ -395,7 +395,7 @@ Public Class DataOperations
         rw("application_no") = txtapplication_no.Text
         rw("application_name") = txtapplication_name.Text
         rw("application_class") = txtapplication_class.Text
-        rw("max_users") = txtmax_users.Text
+        rw("max_users") = CDec(txtmax_users.Text)
         rw("sla_coretime") = txtsla_coretime.Text
         rw("sla_responsetime") = txtsla_responsetime.Text
         rw("sla_rto") = txtsla_rto.Text
