@@ -71,7 +71,7 @@ Public Class Site
     End Function
 
     Public Sub AddUser(ByVal name As String, ByVal password As String)
-        Dim hash As Byte() = Security.Cryptography.MD5.Create().ComputeHash(Text.Encoding.ASCII.GetBytes(password))
+        Dim hash As Byte() = Security.Cryptography.MD5.Create().ComputeHash(Text.Encoding.UTF8.GetBytes(password))
         Sql("INSERT INTO svc_users_and_roles (username, userpassword) VALUES (?, ?)", name, BitConverter.ToString(hash).Replace("-", ""))
     End Sub
 

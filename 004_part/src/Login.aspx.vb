@@ -77,7 +77,7 @@ Public Class Login
       daUsers.Fill(dsUsers, "dtUsers")
 
       sSourceData = txtPassword.Text ' Get the password into a byte array.
-      tmpSource = ASCIIEncoding.ASCII.GetBytes(sSourceData) '  Compute the hash.
+      tmpSource = Encoding.UTF8.GetBytes(sSourceData) '  Compute the hash.
 
       Dim Md5 As New Security.Cryptography.MD5CryptoServiceProvider
       tmpHash = Md5.ComputeHash(tmpSource)
@@ -186,7 +186,7 @@ Public Class Login
          rowCurrency("hostname") = Request.UserHostName
          rowCurrency("ip") = Request.UserHostAddress
          rowCurrency("login_date_time") = DateTime.Now
-         rowCurrency("login_username") = Request.LogonUserIdentity.Name
+         rowCurrency("login_username") = txtUserName.Text
          rowCurrency("login_successful_flag") = Successful
          dsAcccessLog.Tables(0).Rows.Add(rowCurrency)
          daAccessLog.Update(dsAcccessLog)
