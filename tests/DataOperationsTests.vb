@@ -27,9 +27,9 @@ Public Class DataOperationsTests
 
     <Fact>
     Public Sub ViewShowsTheRecordReadOnly()
-        Dim number As Long = site.AddRecord("application_no", "V1", "application_name", "Viewed app", "sla_review_frequency", "Monthly", "max_users", "7")
+        Dim number As Long = site.AddRecord("application_no", "V1", "application_name", "Viewed app", "sla_review_frequency", "Monthly", "max_users", "7", "sec_url", Nothing)
         Dim view As Page = browser.Get("DataOperations_pri.aspx?lang=pri&mode=view&documentation_no=" & number)
-        Assert.Equal({number.ToString(), "V1", "Viewed app", "7", "Monthly"}, {view.Field("txtdocumentation_no"), view.Field("txtapplication_no"), view.Field("txtapplication_name"), view.Field("txtmax_users"), view.Field("ddwnlsla_review_frequency")})
+        Assert.Equal({number.ToString(), "V1", "Viewed app", "7", "Monthly", ""}, {view.Field("txtdocumentation_no"), view.Field("txtapplication_no"), view.Field("txtapplication_name"), view.Field("txtmax_users"), view.Field("ddwnlsla_review_frequency"), view.Field("txtsec_url")})
         Assert.Equal(18, Regex.Matches(view.Body, "readonly=""ReadOnly""").Count)
         For Each button As String In {"btnAdd", "btnUpdate", "btnDelete"}
             Assert.Matches("name=""" & button & """[^>]*disabled=""disabled""", view.Body)
@@ -38,7 +38,7 @@ Public Class DataOperationsTests
 
     <Fact>
     Public Sub UpdateChangesTheEditedFieldsOnly()
-        Dim number As Long = site.AddRecord("application_no", "U1", "application_name", "Old name", "sla_rto", "4", "it_support_name", "Ann", "sla_review_frequency", "Monthly", "max_users", "1500")
+        Dim number As Long = site.AddRecord("application_no", "U1", "application_name", "Old name", "sla_rto", "4", "it_support_name", "Ann", "sla_review_frequency", "Monthly", "max_users", "1500", "sec_url", Nothing)
         Dim form As Page = browser.Get("DataOperations_pri.aspx?lang=pri&mode=update&documentation_no=" & number)
         Assert.DoesNotMatch("name=""btnUpdate""[^>]*disabled", form.Body)
         Dim updated As Page = browser.Click(form, "btnUpdate", "txtapplication_name", "New name", "ddwnlsla_review_frequency", "Quarterly")

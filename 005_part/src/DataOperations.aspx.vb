@@ -126,6 +126,7 @@ Public Class DataOperations
             If Not (IsClientScriptBlockRegistered("alert")) Then
                 RegisterClientScriptBlock("alert", strScript)
             End If
+            Exit Sub
         Finally
 
         End Try
@@ -152,24 +153,24 @@ Public Class DataOperations
 
         For Each r In dssvc_system_documentation.Tables("dtsvc_system_documentation").Rows
             txtdocumentation_no.Text = CType(r("documentation_no"), Decimal).ToString("N0")
-            txtapplication_no.Text = Trim(r("application_no"))
-            txtapplication_name.Text = Trim(r("application_name"))
-            txtapplication_class.Text = Trim(r("application_class"))
+            txtapplication_no.Text = Trim(r("application_no").ToString())
+            txtapplication_name.Text = Trim(r("application_name").ToString())
+            txtapplication_class.Text = Trim(r("application_class").ToString())
             txtmax_users.Text = CType(r("max_users"), Decimal).ToString("N0")
-            txtsla_coretime.Text = Trim(r("sla_coretime"))
-            txtsla_responsetime.Text = Trim(r("sla_responsetime"))
-            txtsla_rto.Text = Trim(r("sla_rto"))
-            txtproduction_start_date.Text = Trim(r("production_start_date"))
-            txtbp_contact_name.Text = Trim(r("bp_contact_name"))
-            txtbp_contact_email.Text = Trim(r("bp_contact_email"))
-            txtit_support_name.Text = Trim(r("it_support_name"))
-            txtit_support_email.Text = Trim(r("it_support_email"))
-            ddwnlsla_review_frequency.SelectedValue = Trim(r("sla_review_frequency"))
-            txtsla_last_reviewed_date.Text = Trim(r("sla_last_reviewed_date"))
-            txtpri_lang_text.Text = Trim(r("pri_lang_text"))
-            txtsec_lang_text.Text = Trim(r("sec_lang_text"))
-            txtpri_url.Text = Trim(r("pri_url"))
-            txtsec_url.Text = Trim(r("sec_url"))
+            txtsla_coretime.Text = Trim(r("sla_coretime").ToString())
+            txtsla_responsetime.Text = Trim(r("sla_responsetime").ToString())
+            txtsla_rto.Text = Trim(r("sla_rto").ToString())
+            txtproduction_start_date.Text = Trim(r("production_start_date").ToString())
+            txtbp_contact_name.Text = Trim(r("bp_contact_name").ToString())
+            txtbp_contact_email.Text = Trim(r("bp_contact_email").ToString())
+            txtit_support_name.Text = Trim(r("it_support_name").ToString())
+            txtit_support_email.Text = Trim(r("it_support_email").ToString())
+            ddwnlsla_review_frequency.SelectedValue = Trim(r("sla_review_frequency").ToString())
+            txtsla_last_reviewed_date.Text = Trim(r("sla_last_reviewed_date").ToString())
+            txtpri_lang_text.Text = Trim(r("pri_lang_text").ToString())
+            txtsec_lang_text.Text = Trim(r("sec_lang_text").ToString())
+            txtpri_url.Text = Trim(r("pri_url").ToString())
+            txtsec_url.Text = Trim(r("sec_url").ToString())
 
         Next
 
@@ -206,6 +207,7 @@ Public Class DataOperations
             If Not (IsClientScriptBlockRegistered("alert")) Then
                 RegisterClientScriptBlock("alert", strScript)
             End If
+            Exit Sub
         Finally
 
         End Try
@@ -213,24 +215,24 @@ Public Class DataOperations
         For Each r In dssvc_system_documentation.Tables("dtsvc_system_documentation").Rows
             txtdocumentation_no.ReadOnly = True
             txtdocumentation_no.Text = CType(r("documentation_no"), Decimal).ToString("N0")
-            txtapplication_no.Text = Trim(r("application_no"))
-            txtapplication_name.Text = Trim(r("application_name"))
-            txtapplication_class.Text = Trim(r("application_class"))
+            txtapplication_no.Text = Trim(r("application_no").ToString())
+            txtapplication_name.Text = Trim(r("application_name").ToString())
+            txtapplication_class.Text = Trim(r("application_class").ToString())
             txtmax_users.Text = CType(r("max_users"), Decimal).ToString("N0")
-            txtsla_coretime.Text = Trim(r("sla_coretime"))
-            txtsla_responsetime.Text = Trim(r("sla_responsetime"))
-            txtsla_rto.Text = Trim(r("sla_rto"))
-            txtproduction_start_date.Text = Trim(r("production_start_date"))
-            txtbp_contact_name.Text = Trim(r("bp_contact_name"))
-            txtbp_contact_email.Text = Trim(r("bp_contact_email"))
-            txtit_support_name.Text = Trim(r("it_support_name"))
-            txtit_support_email.Text = Trim(r("it_support_email"))
-            ddwnlsla_review_frequency.SelectedValue = Trim(r("sla_review_frequency"))
-            txtsla_last_reviewed_date.Text = Trim(r("sla_last_reviewed_date"))
-            txtpri_lang_text.Text = Trim(r("pri_lang_text"))
-            txtsec_lang_text.Text = Trim(r("sec_lang_text"))
-            txtpri_url.Text = Trim(r("pri_url"))
-            txtsec_url.Text = Trim(r("sec_url"))
+            txtsla_coretime.Text = Trim(r("sla_coretime").ToString())
+            txtsla_responsetime.Text = Trim(r("sla_responsetime").ToString())
+            txtsla_rto.Text = Trim(r("sla_rto").ToString())
+            txtproduction_start_date.Text = Trim(r("production_start_date").ToString())
+            txtbp_contact_name.Text = Trim(r("bp_contact_name").ToString())
+            txtbp_contact_email.Text = Trim(r("bp_contact_email").ToString())
+            txtit_support_name.Text = Trim(r("it_support_name").ToString())
+            txtit_support_email.Text = Trim(r("it_support_email").ToString())
+            ddwnlsla_review_frequency.SelectedValue = Trim(r("sla_review_frequency").ToString())
+            txtsla_last_reviewed_date.Text = Trim(r("sla_last_reviewed_date").ToString())
+            txtpri_lang_text.Text = Trim(r("pri_lang_text").ToString())
+            txtsec_lang_text.Text = Trim(r("sec_lang_text").ToString())
+            txtpri_url.Text = Trim(r("pri_url").ToString())
+            txtsec_url.Text = Trim(r("sec_url").ToString())
         Next
 
     End Sub

@@ -1,4 +1,5 @@
--- The tables and columns that the pages read and write; text columns default to '' (the pages Trim every value).
+-- The tables and columns that the pages read and write; text columns default to ''. The documentation's
+-- text columns may also be NULL, as an Access field that is not required.
 CREATE TABLE personalization_master (
   background TEXT NOT NULL DEFAULT '',
   font_color TEXT NOT NULL DEFAULT '',
@@ -22,21 +23,21 @@ CREATE TABLE svc_access_logs (
 
 CREATE TABLE svc_system_documentation (
   documentation_no INTEGER PRIMARY KEY AUTOINCREMENT,
-  application_no TEXT NOT NULL DEFAULT '',
-  application_name TEXT NOT NULL DEFAULT '',
-  application_class TEXT NOT NULL DEFAULT '',
+  application_no TEXT DEFAULT '',
+  application_name TEXT DEFAULT '',
+  application_class TEXT DEFAULT '',
   max_users INTEGER NOT NULL DEFAULT 0,
-  sla_coretime TEXT NOT NULL DEFAULT '',
-  sla_responsetime TEXT NOT NULL DEFAULT '',
-  sla_rto TEXT NOT NULL DEFAULT '',
-  production_start_date TEXT NOT NULL DEFAULT '',
-  bp_contact_name TEXT NOT NULL DEFAULT '',
-  bp_contact_email TEXT NOT NULL DEFAULT '',
-  it_support_name TEXT NOT NULL DEFAULT '',
-  it_support_email TEXT NOT NULL DEFAULT '',
-  sla_review_frequency TEXT NOT NULL DEFAULT '',
-  sla_last_reviewed_date TEXT NOT NULL DEFAULT '',
-  pri_lang_text TEXT NOT NULL DEFAULT '',
-  sec_lang_text TEXT NOT NULL DEFAULT '',
-  pri_url TEXT NOT NULL DEFAULT '',
-  sec_url TEXT NOT NULL DEFAULT '');
+  sla_coretime TEXT DEFAULT '',
+  sla_responsetime TEXT DEFAULT '',
+  sla_rto TEXT DEFAULT '',
+  production_start_date TEXT DEFAULT '',
+  bp_contact_name TEXT DEFAULT '',
+  bp_contact_email TEXT DEFAULT '',
+  it_support_name TEXT DEFAULT '',
+  it_support_email TEXT DEFAULT '',
+  sla_review_frequency TEXT DEFAULT '',
+  sla_last_reviewed_date TEXT DEFAULT '',
+  pri_lang_text TEXT DEFAULT '',
+  sec_lang_text TEXT DEFAULT '',
+  pri_url TEXT DEFAULT '',
+  sec_url TEXT DEFAULT '');
