@@ -15,39 +15,39 @@ Public Module MainApp
         If System.IO.Directory.Exists("C:\inetpub\wwwroot\bizwizards\installation") = True Then
 
             'Replace the powered_by.gif
-            If System.IO.File.Exists("C:\inetpub\wwwroot\bizwizards\installation\powered_by.gif") = True Then
+            If System.IO.File.Exists("C:\inetpub\wwwroot\bizwizards\installation\powered_by.gif") = True AndAlso System.IO.File.Exists("C:\bizwizards\powered_by.gif") = True Then
                 System.IO.File.Delete("C:\inetpub\wwwroot\bizwizards\installation\powered_by.gif")
                 ' The old copy is deleted first because File.Move throws if the target already
-                ' exists. If the source file is missing, Move throws and nothing after it runs.
+                ' exists. Without a new copy in the source folder, the installed file stays as it is.
                 System.IO.File.Move("C:\bizwizards\powered_by.gif", "C:\inetpub\wwwroot\bizwizards\installation\powered_by.gif")
             End If
 
             'Replace the tellador_logo_200x55.gif
-            If System.IO.File.Exists("C:\inetpub\wwwroot\bizwizards\installation\tellador_logo_200x55.gif") = True Then
+            If System.IO.File.Exists("C:\inetpub\wwwroot\bizwizards\installation\tellador_logo_200x55.gif") = True AndAlso System.IO.File.Exists("C:\bizwizards\tellador_logo_200x55.gif") = True Then
                 System.IO.File.Delete("C:\inetpub\wwwroot\bizwizards\installation\tellador_logo_200x55.gif")
                 System.IO.File.Move("C:\bizwizards\tellador_logo_200x55.gif", "C:\inetpub\wwwroot\bizwizards\installation\tellador_logo_200x55.gif")
             End If
 
             'Replace the web.config
-            If System.IO.File.Exists("C:\inetpub\wwwroot\bizwizards\installation\web.config") = True Then
+            If System.IO.File.Exists("C:\inetpub\wwwroot\bizwizards\installation\web.config") = True AndAlso System.IO.File.Exists("C:\bizwizards\installation_web.config") = True Then
                 System.IO.File.Delete("C:\inetpub\wwwroot\bizwizards\installation\web.config")
                 System.IO.File.Move("C:\bizwizards\installation_web.config", "C:\inetpub\wwwroot\bizwizards\installation\web.config")
             End If
 
             'Replace the installationstart.aspx
-            If System.IO.File.Exists("C:\inetpub\wwwroot\bizwizards\installation\installationstart.aspx") = True Then
+            If System.IO.File.Exists("C:\inetpub\wwwroot\bizwizards\installation\installationstart.aspx") = True AndAlso System.IO.File.Exists("C:\bizwizards\installationstart.aspx") = True Then
                 System.IO.File.Delete("C:\inetpub\wwwroot\bizwizards\installation\installationstart.aspx")
                 System.IO.File.Move("C:\bizwizards\installationstart.aspx", "C:\inetpub\wwwroot\bizwizards\installation\installationstart.aspx")
             End If
 
             'Replace the installationcomplete.aspx
-            If System.IO.File.Exists("C:\inetpub\wwwroot\bizwizards\installation\installationcomplete.aspx") = True Then
+            If System.IO.File.Exists("C:\inetpub\wwwroot\bizwizards\installation\installationcomplete.aspx") = True AndAlso System.IO.File.Exists("C:\bizwizards\installationcomplete.aspx") = True Then
                 System.IO.File.Delete("C:\inetpub\wwwroot\bizwizards\installation\installationcomplete.aspx")
                 System.IO.File.Move("C:\bizwizards\installationcomplete.aspx", "C:\inetpub\wwwroot\bizwizards\installation\installationcomplete.aspx")
             End If
 
             'Replace the validation_error.gif
-            If System.IO.File.Exists("C:\inetpub\wwwroot\bizwizards\installation\validation_error.gif") = True Then
+            If System.IO.File.Exists("C:\inetpub\wwwroot\bizwizards\installation\validation_error.gif") = True AndAlso System.IO.File.Exists("C:\bizwizards\validation_error.gif") = True Then
                 System.IO.File.Delete("C:\inetpub\wwwroot\bizwizards\installation\validation_error.gif")
                 System.IO.File.Move("C:\bizwizards\validation_error.gif", "C:\inetpub\wwwroot\bizwizards\installation\validation_error.gif")
             End If
