@@ -30,11 +30,11 @@ Public Class SearchTests
         Dim fields As New List(Of String)
         For Each name As String In names
             fields.Add(If(name = "sla_review_frequency", "ddwnl", "txt") & name)
-            fields.Add(If(name = "sla_review_frequency", "Quarterly", "v" & Array.IndexOf(names, name)))
+            fields.Add(If(name = "sla_review_frequency", "Quarterly", "v&=" & Array.IndexOf(names, name)))
         Next
         Dim search As Page = browser.Click(form, "btnSearch", fields.ToArray())
         Assert.Equal(HttpStatusCode.Found, search.Status)
-        Assert.EndsWith("SearchResults_pri.aspx?lang=pri&" & String.Join("&", names.Select(Function(n) n & "=" & If(n = "sla_review_frequency", "Quarterly", "v" & Array.IndexOf(names, n)))), search.Location)
+        Assert.EndsWith("SearchResults_pri.aspx?lang=pri&" & String.Join("&", names.Select(Function(n) n & "=" & If(n = "sla_review_frequency", "Quarterly", "v%26%3d" & Array.IndexOf(names, n)))), search.Location)
 
         Assert.Contains("SearchResults_sec.aspx?lang=sec&documentation_no=&", browser.Click(browser.Get("SearchAttributes_sec.aspx?lang=sec"), "btnSearch").Location)
         Assert.EndsWith("DataOperations_pri.aspx?lang=pri&mode=add", browser.Click(form, "btnAdd").Location)

@@ -143,7 +143,7 @@ Public Class Login
          Dim strErrorMessage As String = ""
          Dim strErrorLine As String = ""
 
-         strErrorMessage = ex.Message
+         strErrorMessage = System.Web.HttpUtility.JavaScriptStringEncode(ex.Message)
 
          strErrorLine = "<script language=JavaScript>"
          strErrorLine += "alert('" & strErrorMessage & "');"
@@ -195,7 +195,7 @@ Public Class Login
          Dim strErrorMessage As String = ""
          Dim strErrorLine As String = ""
 
-         strErrorMessage = ex.Message
+         strErrorMessage = System.Web.HttpUtility.JavaScriptStringEncode(ex.Message)
 
          strErrorLine = "<script language=JavaScript>"
          strErrorLine += "alert('" & strErrorMessage & "');"
