@@ -9,7 +9,7 @@ Public Class SearchTests
         matching.Add(site.AddRecord("application_no", "A1", "application_class", applicationClass, "bp_contact_name", "O'Brien", "sla_rto", "4"))
         site.AddRecord("application_no", "A2", "application_class", applicationClass, "bp_contact_name", "Smith")
         site.AddRecord("application_no", "A3", "application_class", "other", "bp_contact_name", "O'Brien")
-        matching.Add(site.AddRecord("application_no", "A4", "application_class", applicationClass, "bp_contact_name", "O'Brien", "sec_url", "http://example.org/a,b"))
+        matching.Add(site.AddRecord("application_no", "A4", "application_class", applicationClass, "bp_contact_name", "O'Brien", "pri_url", Nothing, "sec_url", "http://example.org/a,b?c&d"))
     End Sub
 
     Private ReadOnly Property Filter() As String
@@ -58,7 +58,7 @@ Public Class SearchTests
         Assert.Contains("Content-Disposition: attachment; filename=SearchResults.csv", csv.Headers)
         Dim lines As String() = csv.Body.Split({vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries)
         Assert.Equal("documentation_no,application_no,application_class,sla_coretime,sla_responsetime,sla_rto,production_start_date,bp_contact_name,it_support_name,sla_review_frequency,sla_last_reviewed_date,pri_lang_text,sec_lang_text,pri_url,sec_url", lines(0))
-        Assert.Equal({matching(0) & ",A1," & applicationClass & ",,,4,,O'Brien,,,,,,,", matching(1) & ",A4," & applicationClass & ",,,,,O'Brien,,,,,,,http://example.org/a,b"}, lines.Skip(1))
+        Assert.Equal({matching(0) & ",A1," & applicationClass & ",,,4,,O'Brien,,,,,,,", matching(1) & ",A4," & applicationClass & ",,,,,O'Brien,,,,,,,""http://example.org/a,b?c&d"""}, lines.Skip(1))
     End Sub
 
     <Fact>
@@ -69,7 +69,7 @@ Public Class SearchTests
         Dim records = Xml.Linq.XDocument.Parse(export.Body).Root.Elements("Record").ToList()
         Assert.Equal(matching, records.Select(Function(r) CLng(r.Element("documentation_no").Value)))
         Assert.Equal("O'Brien", records(1).Element("bp_contact_name").Value)
-        Assert.Equal("http://example.org/a,b", records(1).Element("sec_url").Value)
+        Assert.Equal("http://example.org/a,b?c&d", records(1).Element("sec_url").Value)
     End Sub
 
     <Fact>

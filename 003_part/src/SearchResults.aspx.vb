@@ -296,27 +296,29 @@ Public Class SearchResults
 
     Sub btnCSV_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs)
         EmailNotification()
+        ' Each export writes a temporary file of its own, so exports at the same time share none.
+        Dim exportPath As String = Path.GetTempFileName()
 
         ' StreamWriter below opens in append mode. Deleting the old file first makes each export
         ' start from an empty file.
-        If File.Exists(Server.MapPath("SearchResults.csv")) Then
-            File.Delete(Server.MapPath("SearchResults.csv"))
+        If File.Exists(exportPath) Then
+            File.Delete(exportPath)
         End If
 
         ' Encoding.Default writes in the server's ANSI code page, not UTF-8.
-        sw = New StreamWriter(Server.MapPath("SearchResults.csv"), True, System.Text.Encoding.Default)
+        sw = New StreamWriter(exportPath, True, System.Text.Encoding.Default)
         ' The header names and the column order in each row below must match the SELECT list in
         ' Page_Load.
         sw.WriteLine("documentation_no,application_no,application_class,sla_coretime,sla_responsetime,sla_rto,production_start_date,bp_contact_name,it_support_name,sla_review_frequency,sla_last_reviewed_date,pri_lang_text,sec_lang_text,pri_url,sec_url")
         For Each r In dsHeader.Tables("dtHeader").Rows
-            sw.WriteLine(Trim(r("documentation_no")) & "," & Trim(r("application_no")) & "," & Trim(r("application_class")) & "," & Trim(r("sla_coretime")) & "," & Trim(r("sla_responsetime")) & "," & Trim(r("sla_rto")) & "," & Trim(r("production_start_date")) & "," & Trim(r("bp_contact_name")) & "," & Trim(r("it_support_name")) & "," & Trim(r("sla_review_frequency")) & "," & Trim(r("sla_last_reviewed_date")) & "," & Trim(r("pri_lang_text")) & "," & Trim(r("sec_lang_text")) & "," & Trim(r("pri_url")) & "," & Trim(r("sec_url")))
+            sw.WriteLine(CsvField(r("documentation_no")) & "," & CsvField(r("application_no")) & "," & CsvField(r("application_class")) & "," & CsvField(r("sla_coretime")) & "," & CsvField(r("sla_responsetime")) & "," & CsvField(r("sla_rto")) & "," & CsvField(r("production_start_date")) & "," & CsvField(r("bp_contact_name")) & "," & CsvField(r("it_support_name")) & "," & CsvField(r("sla_review_frequency")) & "," & CsvField(r("sla_last_reviewed_date")) & "," & CsvField(r("pri_lang_text")) & "," & CsvField(r("sec_lang_text")) & "," & CsvField(r("pri_url")) & "," & CsvField(r("sec_url")))
         Next
         ' The writer must be closed before FileInfo reads the length, or Content-Length would miss
         ' unflushed bytes.
         sw.Close()
         Dim filePath, fileDirectory As String
         fileDirectory = "SearchResults.csv"
-        filePath = Server.MapPath(fileDirectory)
+        filePath = exportPath
 
         Dim objDownLoadFile As System.IO.FileInfo
         objDownLoadFile = New System.IO.FileInfo(filePath)
@@ -325,10 +327,12 @@ Public Class SearchResults
             Response.Clear()
             ' The attachment disposition makes the browser save the file under this name instead
             ' of showing it inline.
-            Response.AddHeader("Content-Disposition", "attachment; filename=" & objDownLoadFile.Name)
+            Response.AddHeader("Content-Disposition", "attachment; filename=" & fileDirectory)
             Response.AddHeader("Content-Length", objDownLoadFile.Length.ToString())
             Response.ContentType = "application/octet-stream"
-            Response.WriteFile(objDownLoadFile.FullName)
+            ' Read into memory at once, so the temporary file can be deleted before the response ends.
+            Response.WriteFile(objDownLoadFile.FullName, True)
+            File.Delete(filePath)
             Response.End()
             EmailNotification()
         End If
@@ -336,14 +340,16 @@ Public Class SearchResults
     End Sub
     Sub btnXML_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs)
         EmailNotification()
-        If File.Exists(Server.MapPath("SearchResults.xml")) Then
-            File.Delete(Server.MapPath("SearchResults.xml"))
+        Dim exportPath As String = Path.GetTempFileName()
+        If File.Exists(exportPath) Then
+            File.Delete(exportPath)
         End If
 
         ' Same delete-then-append pattern as the CSV export, so the file holds exactly one root
         ' element.
-        sw = New StreamWriter(Server.MapPath("SearchResults.xml"), True, System.Text.Encoding.Default)
-        ' Chr(34) is the double-quote character, so this writes the standard XML declaration.
+        sw = New StreamWriter(exportPath, True, System.Text.Encoding.UTF8)
+        ' Chr(34) is the double-quote character, so this writes the standard XML declaration, which
+        ' names no encoding: the file is UTF-8.
         sw.WriteLine("<?xml version=" & Chr(34) & "1.0" & Chr(34) & " standalone=" & Chr(34) & "yes" & Chr(34) & "?>")
         sw.WriteLine("<svc_system_documentation>")
 
@@ -351,35 +357,35 @@ Public Class SearchResults
 
             sw.WriteLine("<Record>")
 
-            sw.WriteLine("<documentation_no>" & Trim(r("documentation_no")) & "</documentation_no>")
+            sw.WriteLine("<documentation_no>" & XmlField(r("documentation_no")) & "</documentation_no>")
 
-            sw.WriteLine("<application_no>" & Trim(r("application_no")) & "</application_no>")
+            sw.WriteLine("<application_no>" & XmlField(r("application_no")) & "</application_no>")
 
-            sw.WriteLine("<application_class>" & Trim(r("application_class")) & "</application_class>")
+            sw.WriteLine("<application_class>" & XmlField(r("application_class")) & "</application_class>")
 
-            sw.WriteLine("<sla_coretime>" & Trim(r("sla_coretime")) & "</sla_coretime>")
+            sw.WriteLine("<sla_coretime>" & XmlField(r("sla_coretime")) & "</sla_coretime>")
 
-            sw.WriteLine("<sla_responsetime>" & Trim(r("sla_responsetime")) & "</sla_responsetime>")
+            sw.WriteLine("<sla_responsetime>" & XmlField(r("sla_responsetime")) & "</sla_responsetime>")
 
-            sw.WriteLine("<sla_rto>" & Trim(r("sla_rto")) & "</sla_rto>")
+            sw.WriteLine("<sla_rto>" & XmlField(r("sla_rto")) & "</sla_rto>")
 
-            sw.WriteLine("<production_start_date>" & Trim(r("production_start_date")) & "</production_start_date>")
+            sw.WriteLine("<production_start_date>" & XmlField(r("production_start_date")) & "</production_start_date>")
 
-            sw.WriteLine("<bp_contact_name>" & Trim(r("bp_contact_name")) & "</bp_contact_name>")
+            sw.WriteLine("<bp_contact_name>" & XmlField(r("bp_contact_name")) & "</bp_contact_name>")
 
-            sw.WriteLine("<it_support_name>" & Trim(r("it_support_name")) & "</it_support_name>")
+            sw.WriteLine("<it_support_name>" & XmlField(r("it_support_name")) & "</it_support_name>")
 
-            sw.WriteLine("<sla_review_frequency>" & Trim(r("sla_review_frequency")) & "</sla_review_frequency>")
+            sw.WriteLine("<sla_review_frequency>" & XmlField(r("sla_review_frequency")) & "</sla_review_frequency>")
 
-            sw.WriteLine("<sla_last_reviewed_date>" & Trim(r("sla_last_reviewed_date")) & "</sla_last_reviewed_date>")
+            sw.WriteLine("<sla_last_reviewed_date>" & XmlField(r("sla_last_reviewed_date")) & "</sla_last_reviewed_date>")
 
-            sw.WriteLine("<pri_lang_text>" & Trim(r("pri_lang_text")) & "</pri_lang_text>")
+            sw.WriteLine("<pri_lang_text>" & XmlField(r("pri_lang_text")) & "</pri_lang_text>")
 
-            sw.WriteLine("<sec_lang_text>" & Trim(r("sec_lang_text")) & "</sec_lang_text>")
+            sw.WriteLine("<sec_lang_text>" & XmlField(r("sec_lang_text")) & "</sec_lang_text>")
 
-            sw.WriteLine("<pri_url>" & Trim(r("pri_url")) & "</pri_url>")
+            sw.WriteLine("<pri_url>" & XmlField(r("pri_url")) & "</pri_url>")
 
-            sw.WriteLine("<sec_url>" & Trim(r("sec_url")) & "</sec_url>")
+            sw.WriteLine("<sec_url>" & XmlField(r("sec_url")) & "</sec_url>")
 
             sw.WriteLine("</Record>")
 
@@ -389,7 +395,7 @@ Public Class SearchResults
         sw.Close()
         Dim filePath, fileDirectory As String
         fileDirectory = "SearchResults.xml"
-        filePath = Server.MapPath(fileDirectory)
+        filePath = exportPath
 
 
         Dim objDownLoadFile As System.IO.FileInfo
@@ -397,10 +403,12 @@ Public Class SearchResults
 
         If objDownLoadFile.Exists Then
             Response.Clear()
-            Response.AddHeader("Content-Disposition", "attachment; filename=" & objDownLoadFile.Name)
+            Response.AddHeader("Content-Disposition", "attachment; filename=" & fileDirectory)
             Response.AddHeader("Content-Length", objDownLoadFile.Length.ToString())
             Response.ContentType = "application/octet-stream"
-            Response.WriteFile(objDownLoadFile.FullName)
+            ' Read into memory at once, so the temporary file can be deleted before the response ends.
+            Response.WriteFile(objDownLoadFile.FullName, True)
+            File.Delete(filePath)
             Response.End()
         End If
 
@@ -411,9 +419,9 @@ Public Class SearchResults
         ' The same lang rule applies here: anything except "pri" opens the secondary print page.
         ' All fifteen filters are passed on so the preview can rebuild the same result set.
         If Request.QueryString("lang") = "pri" Then
-            previewurl = "Print_pri.aspx?documentation_no=" & Request.QueryString("documentation_no") & "&application_no=" & Request.QueryString("application_no") & "&application_class=" & Request.QueryString("application_class") & "&sla_coretime=" & Request.QueryString("sla_coretime") & "&sla_responsetime=" & Request.QueryString("sla_responsetime") & "&sla_rto=" & Request.QueryString("sla_rto") & "&production_start_date=" & Request.QueryString("production_start_date") & "&bp_contact_name=" & Request.QueryString("bp_contact_name") & "&it_support_name=" & Request.QueryString("it_support_name") & "&sla_review_frequency=" & Request.QueryString("sla_review_frequency") & "&sla_last_reviewed_date=" & Request.QueryString("sla_last_reviewed_date") & "&pri_lang_text=" & Request.QueryString("pri_lang_text") & "&sec_lang_text=" & Request.QueryString("sec_lang_text") & "&pri_url=" & Request.QueryString("pri_url") & "&sec_url=" & Request.QueryString("sec_url") & ""
+            previewurl = "Print_pri.aspx?documentation_no=" & Server.UrlEncode(Request.QueryString("documentation_no")) & "&application_no=" & Server.UrlEncode(Request.QueryString("application_no")) & "&application_class=" & Server.UrlEncode(Request.QueryString("application_class")) & "&sla_coretime=" & Server.UrlEncode(Request.QueryString("sla_coretime")) & "&sla_responsetime=" & Server.UrlEncode(Request.QueryString("sla_responsetime")) & "&sla_rto=" & Server.UrlEncode(Request.QueryString("sla_rto")) & "&production_start_date=" & Server.UrlEncode(Request.QueryString("production_start_date")) & "&bp_contact_name=" & Server.UrlEncode(Request.QueryString("bp_contact_name")) & "&it_support_name=" & Server.UrlEncode(Request.QueryString("it_support_name")) & "&sla_review_frequency=" & Server.UrlEncode(Request.QueryString("sla_review_frequency")) & "&sla_last_reviewed_date=" & Server.UrlEncode(Request.QueryString("sla_last_reviewed_date")) & "&pri_lang_text=" & Server.UrlEncode(Request.QueryString("pri_lang_text")) & "&sec_lang_text=" & Server.UrlEncode(Request.QueryString("sec_lang_text")) & "&pri_url=" & Server.UrlEncode(Request.QueryString("pri_url")) & "&sec_url=" & Server.UrlEncode(Request.QueryString("sec_url")) & ""
         Else
-            previewurl = "Print_sec.aspx?documentation_no=" & Request.QueryString("documentation_no") & "&application_no=" & Request.QueryString("application_no") & "&application_class=" & Request.QueryString("application_class") & "&sla_coretime=" & Request.QueryString("sla_coretime") & "&sla_responsetime=" & Request.QueryString("sla_responsetime") & "&sla_rto=" & Request.QueryString("sla_rto") & "&production_start_date=" & Request.QueryString("production_start_date") & "&bp_contact_name=" & Request.QueryString("bp_contact_name") & "&it_support_name=" & Request.QueryString("it_support_name") & "&sla_review_frequency=" & Request.QueryString("sla_review_frequency") & "&sla_last_reviewed_date=" & Request.QueryString("sla_last_reviewed_date") & "&pri_lang_text=" & Request.QueryString("pri_lang_text") & "&sec_lang_text=" & Request.QueryString("sec_lang_text") & "&pri_url=" & Request.QueryString("pri_url") & "&sec_url=" & Request.QueryString("sec_url") & ""
+            previewurl = "Print_sec.aspx?documentation_no=" & Server.UrlEncode(Request.QueryString("documentation_no")) & "&application_no=" & Server.UrlEncode(Request.QueryString("application_no")) & "&application_class=" & Server.UrlEncode(Request.QueryString("application_class")) & "&sla_coretime=" & Server.UrlEncode(Request.QueryString("sla_coretime")) & "&sla_responsetime=" & Server.UrlEncode(Request.QueryString("sla_responsetime")) & "&sla_rto=" & Server.UrlEncode(Request.QueryString("sla_rto")) & "&production_start_date=" & Server.UrlEncode(Request.QueryString("production_start_date")) & "&bp_contact_name=" & Server.UrlEncode(Request.QueryString("bp_contact_name")) & "&it_support_name=" & Server.UrlEncode(Request.QueryString("it_support_name")) & "&sla_review_frequency=" & Server.UrlEncode(Request.QueryString("sla_review_frequency")) & "&sla_last_reviewed_date=" & Server.UrlEncode(Request.QueryString("sla_last_reviewed_date")) & "&pri_lang_text=" & Server.UrlEncode(Request.QueryString("pri_lang_text")) & "&sec_lang_text=" & Server.UrlEncode(Request.QueryString("sec_lang_text")) & "&pri_url=" & Server.UrlEncode(Request.QueryString("pri_url")) & "&sec_url=" & Server.UrlEncode(Request.QueryString("sec_url")) & ""
         End If
 
         Dim msg As String = ""
@@ -511,6 +519,21 @@ Public Class SearchResults
             End If
         Next
         Return sb.ToString()
+    End Function
+
+    ' A value of a CSV row: an empty field for a null, and a quoted one when it holds a comma, a quote or
+    ' a line break.
+    Private Function CsvField(ByVal value As Object) As String
+        Dim text As String = Trim(value.ToString())
+        If text.IndexOfAny(New Char() {","c, """"c, ControlChars.Cr, ControlChars.Lf}) >= 0 Then
+            Return """" & text.Replace("""", """""") & """"
+        End If
+        Return text
+    End Function
+
+    ' The text of an XML element: empty for a null, with &, < and > and the quotes escaped.
+    Private Function XmlField(ByVal value As Object) As String
+        Return System.Security.SecurityElement.Escape(Trim(value.ToString()))
     End Function
 
     Private Sub EmailNotification()
