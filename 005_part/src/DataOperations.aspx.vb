@@ -302,6 +302,7 @@ Public Class DataOperations
             If Not (IsClientScriptBlockRegistered("alert")) Then
                 RegisterClientScriptBlock("alert", strScript)
             End If
+            Exit Sub
         Finally
 
         End Try
@@ -384,6 +385,7 @@ Public Class DataOperations
             If Not (IsClientScriptBlockRegistered("alert")) Then
                 RegisterClientScriptBlock("alert", strScript)
             End If
+            Exit Sub
         Finally
 
         End Try
@@ -468,6 +470,7 @@ Public Class DataOperations
             If Not (IsClientScriptBlockRegistered("alert")) Then
                 RegisterClientScriptBlock("alert", strScript)
             End If
+            Exit Sub
         Finally
 
         End Try
