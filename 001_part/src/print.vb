@@ -28,7 +28,7 @@ Public Class Print
     Public hf_font As String = ""
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Init
-        Dim criteria1, connectionStr1, temp_AccessDataSource1 As String
+        Dim criteria1, connectionStr1 As String
         Dim connection1 As OleDbConnection
         Dim cb1 As OleDbCommandBuilder
         ' Open Database Connection

@@ -252,8 +252,6 @@ Public Class SearchResults
         Catch exc As Exception
             Dim msg As String = ""
             Dim strMsg As String = ""
-            Dim strStyle As String = ""
-            Dim strScript As String = ""
             strMsg = ScriptString(exc.Message)
             msg = "<script language=JavaScript>"
             msg += "alert('" + strMsg + "');"
@@ -425,9 +423,6 @@ Public Class SearchResults
         End If
 
         Dim msg As String = ""
-        Dim strMsg As String = ""
-        Dim strStyle As String = ""
-        Dim strScript As String = ""
 
 
         msg = "<script language=javascript>window.open('" + ScriptString(previewurl) + "')"
@@ -486,8 +481,6 @@ Public Class SearchResults
         Catch ex As Exception
             Dim msg As String = ""
             Dim strMsg As String = ""
-            Dim strStyle As String = ""
-            Dim strScript As String = ""
             ' ScriptString keeps the provider's message from breaking out of the alert's quoted
             ' string.
             strMsg = ScriptString(ex.Message)

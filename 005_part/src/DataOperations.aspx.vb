@@ -273,8 +273,6 @@ Public Class DataOperations
 
         Dim jSScript As String
         Dim jEScript As String
-        Dim strScript1 As String
-        Dim strScript2 As String
         Dim coibuilder As OleDbCommandBuilder
         Dim dscust As DataSet
         Dim rw As DataRow
@@ -355,8 +353,6 @@ Public Class DataOperations
 
         Dim jSScript As String
         Dim jEScript As String
-        Dim strScript1 As String
-        Dim strScript2 As String
         Dim coibuilder As OleDbCommandBuilder
         Dim dscust As DataSet
         Dim rw As DataRow
@@ -441,8 +437,6 @@ Public Class DataOperations
 
         Dim jSScript As String
         Dim jEScript As String
-        Dim strScript1 As String
-        Dim strScript2 As String
         Dim coibuilder As OleDbCommandBuilder
         Dim dscust As DataSet
         Dim rw As DataRow
