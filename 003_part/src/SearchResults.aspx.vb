@@ -314,23 +314,22 @@ Public Class SearchResults
         ' The writer must be closed before FileInfo reads the length, or Content-Length would miss
         ' unflushed bytes.
         sw.Close()
-        Dim filePath, fileDirectory As String
-        fileDirectory = "SearchResults.csv"
-        filePath = exportPath
+        Dim fileName As String
+        fileName = "SearchResults.csv"
 
         Dim objDownLoadFile As System.IO.FileInfo
-        objDownLoadFile = New System.IO.FileInfo(filePath)
+        objDownLoadFile = New System.IO.FileInfo(exportPath)
 
         If objDownLoadFile.Exists Then
             Response.Clear()
             ' The attachment disposition makes the browser save the file under this name instead
             ' of showing it inline.
-            Response.AddHeader("Content-Disposition", "attachment; filename=" & fileDirectory)
+            Response.AddHeader("Content-Disposition", "attachment; filename=" & fileName)
             Response.AddHeader("Content-Length", objDownLoadFile.Length.ToString())
             Response.ContentType = "application/octet-stream"
             ' Read into memory at once, so the temporary file can be deleted before the response ends.
             Response.WriteFile(objDownLoadFile.FullName, True)
-            File.Delete(filePath)
+            File.Delete(exportPath)
             Response.End()
             EmailNotification()
         End If
@@ -391,22 +390,21 @@ Public Class SearchResults
 
         sw.WriteLine("</svc_system_documentation>")
         sw.Close()
-        Dim filePath, fileDirectory As String
-        fileDirectory = "SearchResults.xml"
-        filePath = exportPath
+        Dim fileName As String
+        fileName = "SearchResults.xml"
 
 
         Dim objDownLoadFile As System.IO.FileInfo
-        objDownLoadFile = New System.IO.FileInfo(filePath)
+        objDownLoadFile = New System.IO.FileInfo(exportPath)
 
         If objDownLoadFile.Exists Then
             Response.Clear()
-            Response.AddHeader("Content-Disposition", "attachment; filename=" & fileDirectory)
+            Response.AddHeader("Content-Disposition", "attachment; filename=" & fileName)
             Response.AddHeader("Content-Length", objDownLoadFile.Length.ToString())
             Response.ContentType = "application/octet-stream"
             ' Read into memory at once, so the temporary file can be deleted before the response ends.
             Response.WriteFile(objDownLoadFile.FullName, True)
-            File.Delete(filePath)
+            File.Delete(exportPath)
             Response.End()
         End If
 
