@@ -178,18 +178,18 @@ Public Class Login
          dsAccessLog = New DataSet()
          daAccessLog.Fill(dsAccessLog, "dtAccessLog")
 
-         Dim dsAcccessLog As New DataSet()
-         daAccessLog.Fill(dsAcccessLog)
+         Dim dsNewAccessLog As New DataSet()
+         daAccessLog.Fill(dsNewAccessLog)
 
-         Dim rowCurrency As DataRow = dsAcccessLog.Tables(0).NewRow()
+         Dim rowAccessLog As DataRow = dsNewAccessLog.Tables(0).NewRow()
 
-         rowCurrency("hostname") = Request.UserHostName
-         rowCurrency("ip") = Request.UserHostAddress
-         rowCurrency("login_date_time") = DateTime.Now
-         rowCurrency("login_username") = txtUserName.Text
-         rowCurrency("login_successful_flag") = Successful
-         dsAcccessLog.Tables(0).Rows.Add(rowCurrency)
-         daAccessLog.Update(dsAcccessLog)
+         rowAccessLog("hostname") = Request.UserHostName
+         rowAccessLog("ip") = Request.UserHostAddress
+         rowAccessLog("login_date_time") = DateTime.Now
+         rowAccessLog("login_username") = txtUserName.Text
+         rowAccessLog("login_successful_flag") = Successful
+         dsNewAccessLog.Tables(0).Rows.Add(rowAccessLog)
+         daAccessLog.Update(dsNewAccessLog)
 
       Catch ex As Exception
          Dim strErrorMessage As String = ""
