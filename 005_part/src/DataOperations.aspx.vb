@@ -101,7 +101,7 @@ Public Class DataOperations
             btnDelete.Enabled = False
         End If
 
-        Dim coibuilder As OleDbCommandBuilder
+        Dim builder As OleDbCommandBuilder
         Dim objConnection As OleDb.OleDbConnection
         Dim strConnection As String
         Dim strSQL As String
@@ -110,7 +110,7 @@ Public Class DataOperations
         strSQL = "SELECT * FROM svc_system_documentation WHERE documentation_no = ?"
         dasvc_system_documentation = New OleDb.OleDbDataAdapter(strSQL, objConnection)
         dasvc_system_documentation.SelectCommand.Parameters.AddWithValue("@documentation_no", Request.QueryString("documentation_no"))
-        coibuilder = New OleDbCommandBuilder(dasvc_system_documentation)
+        builder = New OleDbCommandBuilder(dasvc_system_documentation)
 
         dssvc_system_documentation = New DataSet
         Try
@@ -182,7 +182,7 @@ Public Class DataOperations
         btnUpdate.Enabled = True
         btnDelete.Enabled = False
 
-        Dim coibuilder As OleDbCommandBuilder
+        Dim builder As OleDbCommandBuilder
         Dim objConnection As OleDb.OleDbConnection
         Dim strConnection As String
         Dim strSQL As String
@@ -191,7 +191,7 @@ Public Class DataOperations
         strSQL = "SELECT * FROM svc_system_documentation WHERE documentation_no = ?"
         dasvc_system_documentation = New OleDb.OleDbDataAdapter(strSQL, objConnection)
         dasvc_system_documentation.SelectCommand.Parameters.AddWithValue("@documentation_no", Request.QueryString("documentation_no"))
-        coibuilder = New OleDbCommandBuilder(dasvc_system_documentation)
+        builder = New OleDbCommandBuilder(dasvc_system_documentation)
 
         dssvc_system_documentation = New DataSet
         Try
@@ -273,7 +273,7 @@ Public Class DataOperations
 
         Dim jSScript As String
         Dim jEScript As String
-        Dim coibuilder As OleDbCommandBuilder
+        Dim builder As OleDbCommandBuilder
         Dim dscust As DataSet
         Dim rw As DataRow
         Dim strConnection As String
@@ -284,7 +284,7 @@ Public Class DataOperations
         objConnection = New OleDb.OleDbConnection(strConnection)
         strSQL = "SELECT * FROM svc_system_documentation WHERE documentation_no = 1"
         dasvc_system_documentation = New OleDb.OleDbDataAdapter(strSQL, objConnection)
-        coibuilder = New OleDbCommandBuilder(dasvc_system_documentation)
+        builder = New OleDbCommandBuilder(dasvc_system_documentation)
 
         dssvc_system_documentation = New DataSet
         Try
@@ -353,7 +353,7 @@ Public Class DataOperations
 
         Dim jSScript As String
         Dim jEScript As String
-        Dim coibuilder As OleDbCommandBuilder
+        Dim builder As OleDbCommandBuilder
         Dim dscust As DataSet
         Dim rw As DataRow
         Dim strConnection As String
@@ -365,7 +365,7 @@ Public Class DataOperations
         strSQL = "SELECT * FROM svc_system_documentation WHERE documentation_no = ?"
         dasvc_system_documentation = New OleDb.OleDbDataAdapter(strSQL, objConnection)
         dasvc_system_documentation.SelectCommand.Parameters.AddWithValue("@documentation_no", Request.QueryString("documentation_no"))
-        coibuilder = New OleDbCommandBuilder(dasvc_system_documentation)
+        builder = New OleDbCommandBuilder(dasvc_system_documentation)
 
         dssvc_system_documentation = New DataSet
         Try
@@ -437,7 +437,7 @@ Public Class DataOperations
 
         Dim jSScript As String
         Dim jEScript As String
-        Dim coibuilder As OleDbCommandBuilder
+        Dim builder As OleDbCommandBuilder
         Dim dscust As DataSet
         Dim rw As DataRow
         Dim strConnection As String
@@ -449,7 +449,7 @@ Public Class DataOperations
         strSQL = "SELECT * FROM svc_system_documentation WHERE documentation_no = ?"
         dasvc_system_documentation = New OleDb.OleDbDataAdapter(strSQL, objConnection)
         dasvc_system_documentation.SelectCommand.Parameters.AddWithValue("@documentation_no", Request.QueryString("documentation_no"))
-        coibuilder = New OleDbCommandBuilder(dasvc_system_documentation)
+        builder = New OleDbCommandBuilder(dasvc_system_documentation)
         dssvc_system_documentation = New DataSet
         Try
             dasvc_system_documentation.Fill(dssvc_system_documentation, "dtsvc_system_documentation")
@@ -534,9 +534,9 @@ Public Class DataOperations
         Dim strConnection As String = "Provider=Microsoft.Jet.OleDb.4.0; Data Source=C:\tellador\cyvelix.mdb;"
         Dim strSQL As String = "SELECT * FROM personalization_master"
         Dim objConnection As New OleDb.OleDbConnection(strConnection)
-        Dim coibuilder As OleDbCommandBuilder
+        Dim builder As OleDbCommandBuilder
         daPersonalization = New OleDb.OleDbDataAdapter(strSQL, objConnection)
-        coibuilder = New OleDbCommandBuilder(daPersonalization)
+        builder = New OleDbCommandBuilder(daPersonalization)
 
         Try
             dsPersonalization = New DataSet
