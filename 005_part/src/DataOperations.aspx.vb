@@ -274,7 +274,7 @@ Public Class DataOperations
         Dim jSScript As String
         Dim jEScript As String
         Dim builder As OleDbCommandBuilder
-        Dim dscust As DataSet
+        Dim dsRecord As DataSet
         Dim rw As DataRow
         Dim strConnection As String
         Dim objConnection As OleDb.OleDbConnection
@@ -304,9 +304,9 @@ Public Class DataOperations
         Finally
 
         End Try
-        dscust = New DataSet
-        dasvc_system_documentation.Fill(dscust)
-        rw = dscust.Tables(0).NewRow()
+        dsRecord = New DataSet
+        dasvc_system_documentation.Fill(dsRecord)
+        rw = dsRecord.Tables(0).NewRow()
         rw("application_no") = txtapplication_no.Text
         rw("application_name") = txtapplication_name.Text
         rw("application_class") = txtapplication_class.Text
@@ -325,8 +325,8 @@ Public Class DataOperations
         rw("sec_lang_text") = txtsec_lang_text.Text
         rw("pri_url") = txtpri_url.Text
         rw("sec_url") = txtsec_url.Text
-        dscust.Tables(0).Rows.Add(rw)
-        dasvc_system_documentation.Update(dscust)
+        dsRecord.Tables(0).Rows.Add(rw)
+        dasvc_system_documentation.Update(dsRecord)
 
         Call FileUpload()
 
@@ -354,7 +354,7 @@ Public Class DataOperations
         Dim jSScript As String
         Dim jEScript As String
         Dim builder As OleDbCommandBuilder
-        Dim dscust As DataSet
+        Dim dsRecord As DataSet
         Dim rw As DataRow
         Dim strConnection As String
         Dim objConnection As OleDb.OleDbConnection
@@ -386,12 +386,12 @@ Public Class DataOperations
 
         End Try
 
-        dscust = New DataSet
-        dasvc_system_documentation.Fill(dscust)
-        Dim drowss As DataTable = dscust.Tables(0)
-        drowss.PrimaryKey = New DataColumn() {drowss.Columns("documentation_no")}
+        dsRecord = New DataSet
+        dasvc_system_documentation.Fill(dsRecord)
+        Dim dtRecord As DataTable = dsRecord.Tables(0)
+        dtRecord.PrimaryKey = New DataColumn() {dtRecord.Columns("documentation_no")}
 
-        rw = drowss.Rows.Find(Request.QueryString("documentation_no"))
+        rw = dtRecord.Rows.Find(Request.QueryString("documentation_no"))
         rw("application_no") = txtapplication_no.Text
         rw("application_name") = txtapplication_name.Text
         rw("application_class") = txtapplication_class.Text
@@ -411,7 +411,7 @@ Public Class DataOperations
         rw("pri_url") = txtpri_url.Text
         rw("sec_url") = txtsec_url.Text
 
-        dasvc_system_documentation.Update(dscust)
+        dasvc_system_documentation.Update(dsRecord)
 
         Call FileUpload()
 
@@ -438,7 +438,7 @@ Public Class DataOperations
         Dim jSScript As String
         Dim jEScript As String
         Dim builder As OleDbCommandBuilder
-        Dim dscust As DataSet
+        Dim dsRecord As DataSet
         Dim rw As DataRow
         Dim strConnection As String
         Dim objConnection As OleDb.OleDbConnection
@@ -469,15 +469,15 @@ Public Class DataOperations
 
         End Try
 
-        dscust = New DataSet
-        dasvc_system_documentation.Fill(dscust)
-        Dim drowss As DataTable = dscust.Tables(0)
-        drowss.PrimaryKey = New DataColumn() {drowss.Columns("documentation_no")}
+        dsRecord = New DataSet
+        dasvc_system_documentation.Fill(dsRecord)
+        Dim dtRecord As DataTable = dsRecord.Tables(0)
+        dtRecord.PrimaryKey = New DataColumn() {dtRecord.Columns("documentation_no")}
 
-        rw = drowss.Rows.Find(Request.QueryString("documentation_no"))
+        rw = dtRecord.Rows.Find(Request.QueryString("documentation_no"))
         rw.Delete()
 
-        dasvc_system_documentation.Update(dscust)
+        dasvc_system_documentation.Update(dsRecord)
 
         Call EmailNotification()
         Call Dashboard()
