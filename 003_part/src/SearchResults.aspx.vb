@@ -345,9 +345,8 @@ Public Class SearchResults
         ' Same delete-then-append pattern as the CSV export, so the file holds exactly one root
         ' element.
         sw = New StreamWriter(exportPath, True, System.Text.Encoding.UTF8)
-        ' Chr(34) is the double-quote character, so this writes the standard XML declaration, which
-        ' names no encoding: the file is UTF-8.
-        sw.WriteLine("<?xml version=" & Chr(34) & "1.0" & Chr(34) & " standalone=" & Chr(34) & "yes" & Chr(34) & "?>")
+        ' The standard XML declaration, which names no encoding: the file is UTF-8.
+        sw.WriteLine("<?xml version=" & ControlChars.Quote & "1.0" & ControlChars.Quote & " standalone=" & ControlChars.Quote & "yes" & ControlChars.Quote & "?>")
         sw.WriteLine("<svc_system_documentation>")
 
         For Each r In dsHeader.Tables("dtHeader").Rows
