@@ -25,7 +25,7 @@ Public Class InstallerTests
 
     ' Runs the installer; returns its exit code and what it and the browser stand-in printed.
     Private Function Install(ByRef output As String) As Integer
-        Dim info As New ProcessStartInfo("mono", """" & Path.Combine(Site.Root, "006_part/src/bin/Debug/net48/MainApp.exe") & """")
+        Dim info As New ProcessStartInfo("mono", """" & Path.Combine(Site.Root, "src/MainApp/bin/Debug/net48/MainApp.exe") & """")
         info.UseShellExecute = False
         info.WorkingDirectory = folder
         info.RedirectStandardOutput = True
